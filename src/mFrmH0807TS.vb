@@ -353,6 +353,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             .gudtラジオボックス項目Data = gudtラジオボックス項目Data                              ' ***04/01/23
             ReDim .gudt項目Data(UBound(gudt項目Data) + 1)                          ' ***04/01/23
             .gudt項目Data = gudt項目Data                                                ' ***04/01/23
+            Call subCommand_処理()
 
             'タイトル設定
             gHeaderTitle = gudt項目Data(0).mstrMemo1.TrimEnd()  ' ***04/02/27
@@ -463,6 +464,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
         End With
 
+        Me.Enabled = True       ' Mono は無効のフォームの Close を無視する
         Me.Close()
 
     End Sub
