@@ -54,6 +54,7 @@ INSERT INTO SITZM VALUES (1, 10, 20250405, 1, 1, 10000, 0, 1000, 10000, 0, 1, 10
         gFrm買掛売掛明細 = New Frm買掛売掛明細.mFrm買掛売掛明細 : gFrmプリント範囲 = New mFrmプリント範囲
         gstrMsgBox.Clear() : mqueHandler.Clear()
         Array.Clear(gudtチェックボックス項目Data, 0, 4) : Array.Clear(gudtラジオボックス項目Data, 0, 4)     '前回の起動の選択を残さない
+        H0807TS.gdtbMain = New DataTable
         Dim frmHost As New H0807TS.mFrmH0807TS
         Dim dlg As mFrmプリント範囲 = gFrmプリント範囲
         AddHandler frmHost.Load, Sub() gudtCommandData(1).mstrConnand = strCommand
