@@ -182,7 +182,7 @@ Namespace Global.GrapeCity.ActiveReports.Document
 End Namespace
 
 Namespace Global.GrapeCity.ActiveReports.Export.Pdf
-    ''' <summary>PDF 書出し（HeiseiKakuGo-W5、UniJIS-UCS2-HW-H、埋め込みなし）</summary>
+    ''' <summary>PDF 書出し（HeiseiKakuGo-W5、UniJIS-UCS2-H、埋め込みなし）</summary>
     Public Class PdfExport
         Public Sub Export(ByVal doc As SectionDocument, ByVal strFile As String)
             Dim lstObj As New List(Of String)
@@ -197,8 +197,8 @@ Namespace Global.GrapeCity.ActiveReports.Export.Pdf
             sbCMap.Append("endcmap CMapName currentdict /CMap defineresource pop end end")
             lstObj.Add("<< /Type /Catalog /Pages 2 0 R >>")
             lstObj.Add("")
-            lstObj.Add("<< /Type /Font /Subtype /Type0 /BaseFont /HeiseiKakuGo-W5 /Encoding /UniJIS-UCS2-HW-H /DescendantFonts [4 0 R] /ToUnicode 5 0 R >>")
-            lstObj.Add("<< /Type /Font /Subtype /CIDFontType0 /BaseFont /HeiseiKakuGo-W5 /CIDSystemInfo << /Registry (Adobe) /Ordering (Japan1) /Supplement 2 >> /FontDescriptor 6 0 R /DW 1000 /W [231 389 500] >>")
+            lstObj.Add("<< /Type /Font /Subtype /Type0 /BaseFont /HeiseiKakuGo-W5 /Encoding /UniJIS-UCS2-H /DescendantFonts [4 0 R] /ToUnicode 5 0 R >>")
+            lstObj.Add("<< /Type /Font /Subtype /CIDFontType0 /BaseFont /HeiseiKakuGo-W5 /CIDSystemInfo << /Registry (Adobe) /Ordering (Japan1) /Supplement 2 >> /FontDescriptor 6 0 R /DW 1000 /W [1 95 500 231 389 500] >>")
             lstObj.Add(fncStream(sbCMap.ToString))
             lstObj.Add("<< /Type /FontDescriptor /FontName /HeiseiKakuGo-W5 /Flags 4 /FontBBox [-92 -250 1010 922] /ItalicAngle 0 /Ascent 880 /Descent -120 /CapHeight 737 /StemV 93 >>")
             For Each pg As Page In doc.Pages

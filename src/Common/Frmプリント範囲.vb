@@ -202,7 +202,7 @@ Namespace Global.Frmプリント範囲
                     sub初期値設定()
                     sub先頭項目へ()
                 Case 13     '担当者
-                    Dim strNo As String = InputBox("担当者番号を入力してください。（０－９９９９９）", CntHP.mcntHP_NAME(0), Format(glngIni担当者, "0"))
+                    Dim strNo As String = InputBox("担当者番号（０－９９９９９）", CntHP.mcntHP_NAME(0), Format(glngIni担当者, "0"))
                     If System.Text.RegularExpressions.Regex.IsMatch(strNo, "^[0-9]{1,5}$") Then
                         glngIni担当者 = CLng(strNo)
                         CntHP.mcntHP_NAME(8) = Format(glngIni担当者, "00000")
