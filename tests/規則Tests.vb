@@ -162,7 +162,11 @@ Public Class 規則
                        sub押す(dlg, Keys.F5)
                        Assert.StartsWith("仕入先を設定してください。", dlg.CntFP.mcntFPstrMsg)
                        Assert.Same(dlg.txt仕入先From, dlg.ActiveControl)
+                       sub押す(dlg, Keys.Enter)
+                       Assert.Same(dlg.txt仕入先From, dlg.ActiveControl)
                        dlg.txt仕入先From.Text = "0"
+                       sub押す(dlg, Keys.Enter)
+                       Assert.Same(dlg.txt仕入先To, dlg.ActiveControl)
                        dlg.chk1_2.Checked = False
                        sub範囲(dlg, False)
                        sub押す(dlg, Keys.F5)
