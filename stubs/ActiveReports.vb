@@ -29,7 +29,6 @@ Namespace Global.GrapeCity.ActiveReports
     Public Class ReportSection
         Public Event Format(ByVal sender As Object, ByVal e As EventArgs)
         Public Height As Single = 0.25
-        Public Visible As Boolean = True
         Public DataField As String = ""         'グループの区切り項目
         Public ReadOnly Controls As New List(Of TextBox)
 
@@ -43,7 +42,6 @@ Namespace Global.GrapeCity.ActiveReports
         Public ReadOnly PageHeader As New ReportSection
         Public ReadOnly GroupHeader1 As New ReportSection
         Public ReadOnly Detail As New ReportSection
-        Public ReadOnly GroupFooter1 As New ReportSection With {.Height = 0}
         Public PageWidth As Single = 11.69F
         Public PageHeight As Single = 8.27F
         Public Margin As Single = 0.4F
@@ -59,7 +57,6 @@ Namespace Global.GrapeCity.ActiveReports
             PageNumber = 0
             For Each dr As DataRow In DataSource.Rows
                 If GroupHeader1.DataField <> "" AndAlso (CurrentRow Is Nothing OrElse Not dr(GroupHeader1.DataField).Equals(objGroup)) Then
-                    If CurrentRow IsNot Nothing Then subSection(GroupFooter1)
                     CurrentRow = dr
                     objGroup = dr(GroupHeader1.DataField)
                     subSection(GroupHeader1)
@@ -67,7 +64,6 @@ Namespace Global.GrapeCity.ActiveReports
                 CurrentRow = dr
                 subSection(Detail)
             Next
-            If CurrentRow IsNot Nothing Then subSection(GroupFooter1)
             If PageNumber = 0 Then subNewPage()
         End Sub
 
@@ -82,7 +78,6 @@ Namespace Global.GrapeCity.ActiveReports
             Dim sngLine As Single
             Dim sngH As Single = sec.Height
             sec.OnFormat()
-            If sec.Visible = False Then Exit Sub
             For Each ctl As TextBox In sec.Controls
                 If ctl.DataField <> "" AndAlso CurrentRow IsNot Nothing Then
                     ctl.Text = Microsoft.VisualBasic.Format(CurrentRow(ctl.DataField), ctl.OutputFormat)

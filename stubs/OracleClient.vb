@@ -11,40 +11,31 @@ Namespace Global.Oracle.DataAccess.Client
         Public Sub New()
         End Sub
 
-        Public Sub New(ByVal strConnect As String)
-            ConnectionString = strConnect
-        End Sub
-
         ' 「User Id=…;Password=…;Data Source=host:port/dbname」を Npgsql の形に直す
-        Public Property ConnectionString() As String
-            Get
-                Return mcnn.ConnectionString
-            End Get
-            Set(ByVal value As String)
-                Dim b As New NpgsqlConnectionStringBuilder
-                For Each strPart As String In value.Split(";"c)
-                    Dim i As Integer = strPart.IndexOf("="c)
-                    If i < 0 Then Continue For
-                    Dim strVal As String = strPart.Substring(i + 1).Trim
-                    Select Case strPart.Substring(0, i).Trim.ToUpper
-                        Case "USER ID" : b.Username = strVal
-                        Case "PASSWORD" : b.Password = strVal
-                        Case "DATA SOURCE"
-                            Dim strHost As String = strVal
-                            If strHost.Contains("/") Then
-                                b.Database = strHost.Substring(strHost.IndexOf("/"c) + 1)
-                                strHost = strHost.Substring(0, strHost.IndexOf("/"c))
-                            End If
-                            If strHost.Contains(":") Then
-                                b.Port = CInt(strHost.Substring(strHost.IndexOf(":"c) + 1))
-                                strHost = strHost.Substring(0, strHost.IndexOf(":"c))
-                            End If
-                            b.Host = strHost
-                    End Select
-                Next
-                mcnn = New NpgsqlConnection(b.ConnectionString)
-            End Set
-        End Property
+        Public Sub New(ByVal strConnect As String)
+            Dim b As New NpgsqlConnectionStringBuilder
+            For Each strPart As String In strConnect.Split(";"c)
+                Dim i As Integer = strPart.IndexOf("="c)
+                If i < 0 Then Continue For
+                Dim strVal As String = strPart.Substring(i + 1).Trim
+                Select Case strPart.Substring(0, i).Trim.ToUpper
+                    Case "USER ID" : b.Username = strVal
+                    Case "PASSWORD" : b.Password = strVal
+                    Case "DATA SOURCE"
+                        Dim strHost As String = strVal
+                        If strHost.Contains("/") Then
+                            b.Database = strHost.Substring(strHost.IndexOf("/"c) + 1)
+                            strHost = strHost.Substring(0, strHost.IndexOf("/"c))
+                        End If
+                        If strHost.Contains(":") Then
+                            b.Port = CInt(strHost.Substring(strHost.IndexOf(":"c) + 1))
+                            strHost = strHost.Substring(0, strHost.IndexOf(":"c))
+                        End If
+                        b.Host = strHost
+                End Select
+            Next
+            mcnn = New NpgsqlConnection(b.ConnectionString)
+        End Sub
 
         Public ReadOnly Property State() As ConnectionState
             Get
@@ -76,7 +67,6 @@ Namespace Global.Oracle.DataAccess.Client
     End Class
 
     Public Class OracleCommand
-        Implements IDisposable
         Friend mcmd As NpgsqlCommand
         Public ReadOnly Parameters As New OracleParameterCollection
 
@@ -88,10 +78,6 @@ Namespace Global.Oracle.DataAccess.Client
         Public Function ExecuteNonQuery() As Integer
             Return mcmd.ExecuteNonQuery()
         End Function
-
-        Public Sub Dispose() Implements IDisposable.Dispose
-            mcmd.Dispose()
-        End Sub
     End Class
 
     Public Class OracleDataAdapter

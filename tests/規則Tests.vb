@@ -146,7 +146,7 @@ Public Class 規則
                       Assert.False(dlg.Controls.OfType(Of TextBox).Any(Function(t) t.Visible AndAlso CInt(t.Tag) = 4))
                   End Sub)
         Dim strDef As String = File.ReadAllText(gstrDef, SJIS)
-        File.WriteAllText(gstrDef, strDef.Replace(",個別店舗  ,2,388,024,", ",個別店舗  ,2,388,024,").Replace("030,040,仕入先ｺｰﾄﾞ,1,030,080,", "030,040,仕入先ｺｰﾄﾞ,2,030,080,").Replace("152,024,個別店舗  ,2", "152,024,個別店舗  ,2").Replace(",1,152,024,個別店舗", ",2,152,024,個別店舗"), SJIS)
+        File.WriteAllText(gstrDef, strDef.Replace("030,040,仕入先ｺｰﾄﾞ,1,030,080,", "030,040,仕入先ｺｰﾄﾞ,2,030,080,").Replace(",1,152,024,個別店舗", ",2,152,024,個別店舗"), SJIS)
         sub起動("", Sub(dlg)
                       Assert.True(dlg.chk1_1.Checked)
                       Assert.True(dlg.chk1_2.Checked)
