@@ -1140,13 +1140,13 @@ Private Const C_Pメーカー売上 As Integer = 1
                 strDATA = strDATA & "店舗合計,"
             Else
                 strDATA = strDATA & drNewRow("TENPO").ToString & ","
-                strDATA = strDATA & gFnc店舗名称取得(CInt(drNewRow("TENPO"))) & ","
+                strDATA = strDATA & fncCSV項目(gFnc店舗名称取得(CInt(drNewRow("TENPO")))) & ","
             End If
 
             '仕入先
             strDATA = strDATA & drNewRow("SIIRECD").ToString & ","
             '仕入先名称
-            strDATA = strDATA & drNewRow("SIIRENM").ToString & ","
+            strDATA = strDATA & fncCSV項目(drNewRow("SIIRENM").ToString) & ","
             '繰越残高
             strDATA = strDATA & drNewRow("ZENZAN").ToString & ","
             '支払
@@ -1185,6 +1185,14 @@ Private Const C_Pメーカー売上 As Integer = 1
 
         Next
 
+    End Function
+
+    'カンマ・引用符を含む項目は引用符で囲む（中の引用符は二重にする）
+    Private Function fncCSV項目(ByVal strItem As String) As String
+        If InStr(strItem, ",") > 0 Or InStr(strItem, """") > 0 Then
+            Return """" & Replace(strItem, """", """""") & """"
+        End If
+        Return strItem
     End Function
 #End Region
 
@@ -1780,7 +1788,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
             ' Four fetches run per supplier in a fixed order: carried balance, period slips,
             ' per-rate tax, then year-to-date. A cancelled fetch shows a message and resets the
-            ' count but does not stop the loop, so later suppliers are still processed.
+            ' count, which later fetches leave at 0, so nothing is output. The loop goes on.
             For i = 0 To gSiire_Max - 1
 
                 .CntFP.mcntFPintPbar(1) = i
@@ -2026,8 +2034,8 @@ Private Const C_Pメーカー売上 As Integer = 1
                 Exit Sub
             Else
                 ' mdecRec_Cnt only marks that a fetch succeeded. It is not the number of rows
-                ' returned.
-                mdecRec_Cnt = 1
+                ' returned. Once a fetch of this run has failed it stays 0.
+                If mdecRec_Cnt <> 0 Then mdecRec_Cnt = 1
                 Call sub前残取得処理_1()
             End If
 
@@ -2094,7 +2102,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                 Call subErr_Syori()
                 Exit Sub
             Else
-                mdecRec_Cnt = 1
+                If mdecRec_Cnt <> 0 Then mdecRec_Cnt = 1
                 Call sub伝票合計取得処理_1()
             End If
 
@@ -2178,7 +2186,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                 fnc買掛税率別取得 = False
                 Exit Function
             Else
-                mdecRec_Cnt = 1
+                If mdecRec_Cnt <> 0 Then mdecRec_Cnt = 1
                 ' Per-rate rows take tax code, rounding code and SOUGAKU from the supplier list. A
                 ' supplier missing from the list is treated as 0 for all three. The store-level
                 ' call is made even when the per-store switch is off.
@@ -2258,7 +2266,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                 Call subErr_Syori()
                 Exit Sub
             Else
-                mdecRec_Cnt = 1
+                If mdecRec_Cnt <> 0 Then mdecRec_Cnt = 1
                 Call sub伝票年取得処理_1()
             End If
 
@@ -2297,7 +2305,7 @@ Private Const C_Pメーカー売上 As Integer = 1
     End Sub
 
     Public Sub gFrmプリント範囲_Out(ByVal e As System.Int32)
-        ' A new print form is built for each key press and dropped after one ShowDialog.
+        ' A new print form is built for each key press and disposed after one ShowDialog.
         ' gintPrintType (1 preview, 2 direct print, 3 PDF) tells it which output to produce.
         Dim frmPRINT As New mFrmRptPrint
 
@@ -2315,6 +2323,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                 Case C_F設定    '設定
                     frmH0807TS_s = New FrmH0807TS_設定
                     frmH0807TS_s.ShowDialog()
+                    frmH0807TS_s.Dispose()
                     frmH0807TS_s = Nothing
                     .CntFP.cntsubFP_Disp(1)
 
@@ -2337,6 +2346,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                         If mdecRec_Cnt > 0 Then
                             gintPrintType = 1
                             frmPRINT.ShowDialog()
+                            frmPRINT.Dispose()
                             frmPRINT = Nothing
 
                         Else
@@ -2365,6 +2375,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
                             gintPrintType = 2
                             frmPRINT.ShowDialog()
+                            frmPRINT.Dispose()
                             frmPRINT = Nothing
 
                             With gobjCommDB
@@ -2396,6 +2407,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                             If work = 0 Then
                                 gintPrintType = 3
                                 frmPRINT.ShowDialog()
+                                frmPRINT.Dispose()
                                 frmPRINT = Nothing
                             End If
 
