@@ -978,7 +978,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
         '現在出力中のタイトルを保存
         With gobjCommDB
-            If .FncGET_MSG(C_委託T, C_委託T) Then
+            If .FncGET_MSG(26, 26) Then
                 gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
             End If
         End With
@@ -1017,7 +1017,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                     '明細出力
                     If fncCSV_Write_Item() Then
                         With gobjCommDB
-                            If .FncGET_MSG(C_レポートF, C_レポートF) Then
+                            If .FncGET_MSG(27, 27) Then
                                 gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                             End If
                         End With
@@ -1029,7 +1029,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
             Case 1
                 With gobjCommDB
-                    If .FncGET_MSG(C_担当者F, C_担当者F) Then
+                    If .FncGET_MSG(21, 21) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
                     gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
@@ -1037,7 +1037,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
             Case 2
                 With gobjCommDB
-                    If .FncGET_MSG(C_担当者T, C_担当者T) Then
+                    If .FncGET_MSG(22, 22) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
                     gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
@@ -1046,7 +1046,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
             Case Else
                 With gobjCommDB
-                    If .FncGET_MSG(C_得意先T, C_得意先T) Then
+                    If .FncGET_MSG(20, 20) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
                     gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
@@ -1076,7 +1076,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             fncCSV_Write_Head = True
         Else
             With gobjCommDB
-                If .FncGET_MSG(C_得意先T, C_得意先T) = True Then
+                If .FncGET_MSG(20, 20) = True Then
                     MsgBox(.mstrMsg_1)
                 End If
             End With
@@ -1100,7 +1100,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             fncCSV_Write_Title = True
         Else
             With gobjCommDB
-                If .FncGET_MSG(C_得意先T, C_得意先T) = True Then
+                If .FncGET_MSG(20, 20) = True Then
                     MsgBox(.mstrMsg_1)
                 End If
 
@@ -1173,7 +1173,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
             If gobjCommDB.pfcCSV_Write_Item(gstrPGMID, True, strDATA) = False Then
                 With gobjCommDB
-                    If .FncGET_MSG(C_得意先T, C_得意先T) = True Then
+                    If .FncGET_MSG(20, 20) = True Then
                         MsgBox(.mstrMsg_1)
                     End If
                 End With
@@ -2366,7 +2366,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
                         If mdecRec_Cnt > 0 Then
                             With gobjCommDB
-                                If .FncGET_MSG(C_クラスT, C_クラスT) Then
+                                If .FncGET_MSG(24, 24) Then
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
@@ -2379,7 +2379,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                             frmPRINT = Nothing
 
                             With gobjCommDB
-                                If .FncGET_MSG(C_委託F, C_委託F) Then
+                                If .FncGET_MSG(25, 25) Then
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
@@ -2396,7 +2396,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
                         If mdecRec_Cnt > 0 Then
                             With gobjCommDB
-                                If .FncGET_MSG(C_レポートT, C_レポートT) Then
+                                If .FncGET_MSG(28, 28) Then
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
@@ -2412,7 +2412,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                             End If
 
                             With gobjCommDB
-                                If .FncGET_MSG(C_レジF, C_レジF) Then
+                                If .FncGET_MSG(29, 29) Then
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
@@ -2756,7 +2756,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             Case 0
                 With gobjCommDB
 
-                    If .FncGET_MSG(C_レジF, C_レジF) Then
+                    If .FncGET_MSG(29, 29) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
 
@@ -2767,7 +2767,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
             Case 1
                 With gobjCommDB
-                    If .FncGET_MSG(C_担当者F, C_担当者F) Then
+                    If .FncGET_MSG(21, 21) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
 
@@ -2778,7 +2778,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             Case 2
 
                 With gobjCommDB
-                    If .FncGET_MSG(C_クラスF, C_クラスF) Then
+                    If .FncGET_MSG(23, 23) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
 
@@ -2790,7 +2790,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             Case Else
                 With gobjCommDB
 
-                    If .FncGET_MSG(C_得意先T, C_得意先T) Then
+                    If .FncGET_MSG(20, 20) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
                     gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
