@@ -982,7 +982,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                 gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
             End If
         End With
-        gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+        gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
 
         ' Full-width and half-width spaces are stripped from the title, so "買 掛 管 理 表" becomes
@@ -1021,7 +1021,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                                 gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                             End If
                         End With
-                        gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                        gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
                         gstrIniCSV_WRITE_PATHLast = gobjCommDB.mstrCSV_Write_Path           ' ＣＳＶ書込パス（最終）"N31":
                     End If
@@ -1032,7 +1032,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                     If .FncGET_MSG(21, 21) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
-                    gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                    gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
                 End With
 
             Case 2
@@ -1040,7 +1040,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                     If .FncGET_MSG(22, 22) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
-                    gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                    gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
                 End With
 
 
@@ -1049,7 +1049,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                     If .FncGET_MSG(20, 20) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
-                    gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                    gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
                 End With
         End Select
 
@@ -1131,7 +1131,7 @@ Private Const C_Pメーカー売上 As Integer = 1
         For Each drNewRow In gdtbMain.Rows
             i = i + 1
             gFrmプリント範囲.CntFP.mcntFPintPbar(1) = i
-            gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F即印刷)
+            gFrmプリント範囲.CntFP.cntsubFP_Disp(6)
 
             strDATA = ""
             '全店合計行は店舗コードを空にして店舗合計と出力
@@ -1775,11 +1775,11 @@ Private Const C_Pメーカー売上 As Integer = 1
                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                 End If
             End With
-            gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+            gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
             .CntFP.mcntFPintPbar(0) = gSiire_Max
             .CntFP.mcntFPintPbar(1) = 0
-            .CntFP.cntsubFP_Disp(C_F即印刷)
+            .CntFP.cntsubFP_Disp(6)
 
             'テーブルクリア
             gdtbMain.Clear()
@@ -1792,7 +1792,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             For i = 0 To gSiire_Max - 1
 
                 .CntFP.mcntFPintPbar(1) = i
-                .CntFP.cntsubFP_Disp(C_F即印刷)
+                .CntFP.cntsubFP_Disp(6)
 
                 '前残高取得=======================================================================================
                 Call sub前残高取得(i)
@@ -1937,9 +1937,9 @@ Private Const C_Pメーカー売上 As Integer = 1
             gdtbMain = dtbSort
 
             .CntFP.mcntFPintPbar(1) = 0
-            .CntFP.cntsubFP_Disp(C_F即印刷)
+            .CntFP.cntsubFP_Disp(6)
             .CntFP.mcntFPstrMsg = ""
-            .CntFP.cntsubFP_Disp(C_F印刷)
+            .CntFP.cntsubFP_Disp(5)
 
 
             '件数チェック
@@ -1956,7 +1956,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                 End If  '件数がなかったらスタート店舗にフォーカス
 
                 .CntFP.mcntFPintPbar(1) = 0
-                .CntFP.cntsubFP_Disp(C_F即印刷)
+                .CntFP.cntsubFP_Disp(6)
             End If
         End With
 
@@ -2297,9 +2297,9 @@ Private Const C_Pメーカー売上 As Integer = 1
         mdecRec_Cnt = 0
         With gFrmプリント範囲
             .CntFP.mcntFPintPbar(1) = 0
-            .CntFP.cntsubFP_Disp(C_F即印刷)
+            .CntFP.cntsubFP_Disp(6)
             .CntFP.mcntFPstrMsg = ""
-            .CntFP.cntsubFP_Disp(C_F印刷)
+            .CntFP.cntsubFP_Disp(5)
         End With
 
     End Sub
@@ -2314,9 +2314,9 @@ Private Const C_Pメーカー売上 As Integer = 1
         With gFrmプリント範囲
 
             .CntFP.mcntFPintPbar(1) = 0
-            .CntFP.cntsubFP_Disp(C_F即印刷)
+            .CntFP.cntsubFP_Disp(6)
             .CntFP.mcntFPstrMsg = ""
-            .CntFP.cntsubFP_Disp(C_F印刷)
+            .CntFP.cntsubFP_Disp(5)
 
             Select Case e
 
@@ -2355,7 +2355,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
-                            gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                            gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
                         End If
                     End If
 
@@ -2370,7 +2370,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
-                            .CntFP.cntsubFP_Disp(C_F印刷)
+                            .CntFP.cntsubFP_Disp(5)
                             .CntFP.Refresh()
 
                             gintPrintType = 2
@@ -2383,7 +2383,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
-                            .CntFP.cntsubFP_Disp(C_F印刷)
+                            .CntFP.cntsubFP_Disp(5)
                             .CntFP.Refresh()
                         End If
                     End If
@@ -2400,7 +2400,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
-                            gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                            gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
                             ' The PDF is produced only when the save dialog returns status 0. Any
                             ' other status only shows its message.
                             work = subPDFFile_Out()
@@ -2416,12 +2416,12 @@ Private Const C_Pメーカー売上 As Integer = 1
                                     gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                                 End If
                             End With
-                            gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                            gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
                         Else
                             With gobjCommDB
                                 gFrmプリント範囲.CntFP.mcntFPstrMsg = ""
                             End With
-                            .CntFP.cntsubFP_Disp(C_F印刷)
+                            .CntFP.cntsubFP_Disp(5)
                         End If
                     End If
                 Case C_FＣＳＶ
@@ -2440,7 +2440,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
                         Else
                             .CntFP.mcntFPstrMsg = ""
-                            .CntFP.cntsubFP_Disp(C_F印刷)
+                            .CntFP.cntsubFP_Disp(5)
                         End If
                     End If
 
@@ -2493,7 +2493,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
                 End With
-                gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
                 Fnc実行条件チェック = False
             Else
@@ -2501,7 +2501,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                 With gobjCommDB
                     If .FncGET_MSG(37, 37) = True Then   '対象データの抽出処理中です。しばらくお待ちください。
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
-                        gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F即印刷)
+                        gFrmプリント範囲.CntFP.cntsubFP_Disp(6)
                         gFrmプリント範囲.CntFP.Refresh()
                     End If
                 End With
@@ -2528,7 +2528,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                 End With
 
                 gFrmプリント範囲.CntFP.mcntFPstrMsg = ""
-                gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
             End If
         End With
@@ -2551,12 +2551,12 @@ Private Const C_Pメーカー売上 As Integer = 1
 
         gFrmプリント範囲.CntFP.mcntFPintPbar(0) = intMax
         gFrmプリント範囲.CntFP.mcntFPintPbar(1) = 0
-        gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F即印刷)
+        gFrmプリント範囲.CntFP.cntsubFP_Disp(6)
 
         intnI = -1
         For ii = 0 To intMax - 1
             gFrmプリント範囲.CntFP.mcntFPintPbar(1) = ii
-            gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F即印刷)
+            gFrmプリント範囲.CntFP.cntsubFP_Disp(6)
             dtbx = dtbSiire.Rows(ii)
 
             ' Report value 0 means the entered date range is used for every supplier, so every
@@ -2631,7 +2631,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             End If
         Next
         gFrmプリント範囲.CntFP.mcntFPintPbar(1) = 0
-        gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F即印刷)
+        gFrmプリント範囲.CntFP.cntsubFP_Disp(6)
         ' gSiire_Max is the number of kept suppliers. It is 0 when none close on the chosen day,
         ' which makes the caller refuse to run.
         gSiire_Max = intnI + 1
@@ -2762,7 +2762,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
                 End With
 
-                gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
 
             Case 1
@@ -2771,7 +2771,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
 
-                    gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                    gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
                 End With
 
@@ -2782,7 +2782,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
 
-                    gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                    gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
                 End With
 
@@ -2793,7 +2793,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                     If .FncGET_MSG(20, 20) Then
                         gFrmプリント範囲.CntFP.mcntFPstrMsg = .mstrMsg_1
                     End If
-                    gFrmプリント範囲.CntFP.cntsubFP_Disp(C_F印刷)
+                    gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
 
                 End With
         End Select
