@@ -145,7 +145,7 @@ Public Class mFrmH0807TS
 
     ''' <summary>
     ''' Each entry item has a From and a To slot at 2n-1 and 2n. For example, supplier (7) maps to
-    ''' 13 and 14. The parsers below also use these constants as plain field positions 18 to 30.
+    ''' 13 and 14.
     ''' </summary>
     Private Const C_店舗F As Integer = 1
     Private Const C_年月F As Integer = 3
@@ -179,10 +179,6 @@ Public Class mFrmH0807TS
     Private Const C_レジT As Integer = 30       ' *05/01/05
     Private Const C_チェック1 As Integer = 1
     Private Const C_チェック2 As Integer = 2
-    ''' <summary>
-    ''' C_チェック2 (2) also serves as the flag value meaning pre-checked when check and radio
-    ''' definitions are parsed.
-    ''' </summary>
     Private Const C_ラジオ1 As Integer = 1
     Private Const C_ラジオ2 As Integer = 2
     Private Const C_ラジオ3 As Integer = 3
@@ -797,20 +793,20 @@ Private Const C_Pメーカー売上 As Integer = 1
             .mstrHeaderNm15 = strData(15)
             .mstrHeaderNm16 = strData(16)
             .mstrHeaderNm17 = strData(17)
-            .mstrHeaderNm18 = strData(C_商品T)
+            .mstrHeaderNm18 = strData(18)
 
-            .mstrHeaderNm19 = strData(C_得意先F)
-            .mstrHeaderNm20 = strData(C_得意先T)
-            .mstrHeaderNm21 = strData(C_担当者F)
-            .mstrHeaderNm22 = strData(C_担当者T)
-            .mstrHeaderNm23 = strData(C_クラスF)
-            .mstrHeaderNm24 = strData(C_クラスT)
-            .mstrHeaderNm25 = strData(C_委託F)
-            .mstrHeaderNm26 = strData(C_委託T)
-            .mstrHeaderNm27 = strData(C_レポートF)
-            .mstrHeaderNm28 = strData(C_レポートT)
-            .mstrHeaderNm29 = strData(C_レジF)
-            .mstrHeaderNm30 = strData(C_レジT)
+            .mstrHeaderNm19 = strData(19)
+            .mstrHeaderNm20 = strData(20)
+            .mstrHeaderNm21 = strData(21)
+            .mstrHeaderNm22 = strData(22)
+            .mstrHeaderNm23 = strData(23)
+            .mstrHeaderNm24 = strData(24)
+            .mstrHeaderNm25 = strData(25)
+            .mstrHeaderNm26 = strData(26)
+            .mstrHeaderNm27 = strData(27)
+            .mstrHeaderNm28 = strData(28)
+            .mstrHeaderNm29 = strData(29)
+            .mstrHeaderNm30 = strData(30)
 
         End With
 
@@ -824,8 +820,8 @@ Private Const C_Pメーカー売上 As Integer = 1
             ' Layout: field 1 is the group flag and field 2 the caption. Fields 3 to 6 give
             ' position and size. Then come six groups of flag, X, Y and caption starting at 7, 11,
             ' 15, 19, 23 and 27, so at least 30 fields are needed.
-            .mintFlag = CInt(strData(C_チェック1))
-            .mstrGbxNm = strData(C_チェック2)
+            .mintFlag = CInt(strData(1))
+            .mstrGbxNm = strData(2)
             .mintLocationX = CInt(strData(3))
             .mintLocationY = CInt(strData(4))
             .mintSizeWidth = CInt(strData(5))
@@ -841,40 +837,40 @@ Private Const C_Pメーカー売上 As Integer = 1
             .mblnchkNm3Flag = CBool(strData(15))
             .mintchkNm3_X = CInt(strData(16))
             .mintchkNm3_Y = CInt(strData(17))
-            .mstrchkNm3 = strData(C_商品T)
-            .mblnchkNm4Flag = CBool(strData(C_得意先F))
-            .mintchkNm4_X = CInt(strData(C_得意先T))
-            .mintchkNm4_Y = CInt(strData(C_担当者F))
-            .mstrchkNm4 = strData(C_担当者T)
-            .mblnchkNm5Flag = CBool(strData(C_クラスF))
-            .mintchkNm5_X = CInt(strData(C_クラスT))
-            .mintchkNm5_Y = CInt(strData(C_委託F))
-            .mstrchkNm5 = strData(C_委託T)
-            .mblnchkNm6Flag = CBool(strData(C_レポートF))
-            .mintchkNm6_X = CInt(strData(C_レポートT))
-            .mintchkNm6_Y = CInt(strData(C_レジF))
-            .mstrchkNm6 = strData(C_レジT)
+            .mstrchkNm3 = strData(18)
+            .mblnchkNm4Flag = CBool(strData(19))
+            .mintchkNm4_X = CInt(strData(20))
+            .mintchkNm4_Y = CInt(strData(21))
+            .mstrchkNm4 = strData(22)
+            .mblnchkNm5Flag = CBool(strData(23))
+            .mintchkNm5_X = CInt(strData(24))
+            .mintchkNm5_Y = CInt(strData(25))
+            .mstrchkNm5 = strData(26)
+            .mblnchkNm6Flag = CBool(strData(27))
+            .mintchkNm6_X = CInt(strData(28))
+            .mintchkNm6_Y = CInt(strData(29))
+            .mstrchkNm6 = strData(30)
 
             ' A box flag of 2 pre-checks that box, while 1 only shows it. In the default
             ' print-store group, "個別店舗" has 1 and "店舗合計" has 2, so all-stores starts checked.
             ' Check boxes test every item independently.
-            If CInt(strData(7)) = C_チェック2 Then
+            If CInt(strData(7)) = 2 Then
                 .mblnchkNm1_Chk = True
             End If
-            If CInt(strData(11)) = C_チェック2 Then
+            If CInt(strData(11)) = 2 Then
                 .mblnchkNm2_Chk = True
             End If
-            If CInt(strData(15)) = C_チェック2 Then
+            If CInt(strData(15)) = 2 Then
 
                 .mblnchkNm3_Chk = True
             End If
-            If CInt(strData(C_得意先F)) = C_チェック2 Then
+            If CInt(strData(19)) = 2 Then
                 .mblnchkNm4_Chk = True
             End If
-            If CInt(strData(C_クラスF)) = C_チェック2 Then
+            If CInt(strData(23)) = 2 Then
                 .mblnchkNm5_Chk = True
             End If
-            If CInt(strData(C_レポートF)) = C_チェック2 Then
+            If CInt(strData(27)) = 2 Then
                 .mblnchkNm6_Chk = True
             End If
 
@@ -887,8 +883,8 @@ Private Const C_Pメーカー売上 As Integer = 1
 
         With gudtラジオボックス項目Data(intI)
 
-            .mintFlag = CInt(strData(C_チェック1))
-            .mstrGbxNm = strData(C_チェック2)
+            .mintFlag = CInt(strData(1))
+            .mstrGbxNm = strData(2)
             .mintLocationX = CInt(strData(3))
             .mintLocationY = CInt(strData(4))
             .mintSizeWidth = CInt(strData(5))
@@ -904,34 +900,34 @@ Private Const C_Pメーカー売上 As Integer = 1
             .mblnchkNm3Flag = CBool(strData(15))
             .mintchkNm3_X = CInt(strData(16))
             .mintchkNm3_Y = CInt(strData(17))
-            .mstrchkNm3 = strData(C_商品T)
-            .mblnchkNm4Flag = CBool(strData(C_得意先F))
-            .mintchkNm4_X = CInt(strData(C_得意先T))
-            .mintchkNm4_Y = CInt(strData(C_担当者F))
-            .mstrchkNm4 = strData(C_担当者T)
-            .mblnchkNm5Flag = CBool(strData(C_クラスF))
-            .mintchkNm5_X = CInt(strData(C_クラスT))
-            .mintchkNm5_Y = CInt(strData(C_委託F))
-            .mstrchkNm5 = strData(C_委託T)
-            .mblnchkNm6Flag = CBool(strData(C_レポートF))
-            .mintchkNm6_X = CInt(strData(C_レポートT))
-            .mintchkNm6_Y = CInt(strData(C_レジF))
-            .mstrchkNm6 = strData(C_レジT)
+            .mstrchkNm3 = strData(18)
+            .mblnchkNm4Flag = CBool(strData(19))
+            .mintchkNm4_X = CInt(strData(20))
+            .mintchkNm4_Y = CInt(strData(21))
+            .mstrchkNm4 = strData(22)
+            .mblnchkNm5Flag = CBool(strData(23))
+            .mintchkNm5_X = CInt(strData(24))
+            .mintchkNm5_Y = CInt(strData(25))
+            .mstrchkNm5 = strData(26)
+            .mblnchkNm6Flag = CBool(strData(27))
+            .mintchkNm6_X = CInt(strData(28))
+            .mintchkNm6_Y = CInt(strData(29))
+            .mstrchkNm6 = strData(30)
 
             ' Radio buttons take only the first option whose flag is 2. Later options marked 2 are
             ' ignored.
-            If CInt(strData(7)) = C_チェック2 Then
+            If CInt(strData(7)) = 2 Then
                 .mblnchkNm1_Chk = True
-            ElseIf CInt(strData(11)) = C_チェック2 Then
+            ElseIf CInt(strData(11)) = 2 Then
                 .mblnchkNm2_Chk = True
-            ElseIf CInt(strData(15)) = C_チェック2 Then
+            ElseIf CInt(strData(15)) = 2 Then
 
                 .mblnchkNm3_Chk = True
-            ElseIf CInt(strData(C_得意先F)) = C_チェック2 Then
+            ElseIf CInt(strData(19)) = 2 Then
                 .mblnchkNm4_Chk = True
-            ElseIf CInt(strData(C_クラスF)) = C_チェック2 Then
+            ElseIf CInt(strData(23)) = 2 Then
                 .mblnchkNm5_Chk = True
-            ElseIf CInt(strData(C_レポートF)) = C_チェック2 Then
+            ElseIf CInt(strData(27)) = 2 Then
                 .mblnchkNm6_Chk = True
             End If
 
