@@ -431,7 +431,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             .CntFP.mcntFPcolFColor(17) = Color.Black
 
             '画面制御用にFunction Keyの状態を保存
-            For i = 1 To C_クラスT
+            For i = 1 To 24
                 ' The function-key states 1 to 24 are saved, and the keys listed below are then
                 ' forced on for the dialog's own control.
                 .Fkey(i) = .CntFP.mcntFPintF_FUNC(i)
@@ -2020,7 +2020,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             .gPara取得(2).blnGetFlag = True      '読込対象項目
             .gPara取得(2).intTotal41 = 1
 
-            .gPara取得(C_RBN2_1).blnGetFlag = True      '年度累計額を合計は４１
+            .gPara取得(41).blnGetFlag = True      '年度累計額を合計は４１
 
             .gPara明細(1).blnGetFlag = True
             .ShowDialog()
@@ -2080,15 +2080,15 @@ Private Const C_Pメーカー売上 As Integer = 1
             .gPara基本(2).intGroup = 0
             .gPara基本(3).intGroup = 1
 
-            .gPara取得(C_日付).blnGetFlag = True      '読込対象項目
+            .gPara取得(3).blnGetFlag = True      '読込対象項目
             .gPara明細(2).blnGetFlag = True      '読込対象項目
             .gPara明細(3).blnGetFlag = True      '読込対象項目
             .gPara明細(4).blnGetFlag = True
             .gPara明細(6).blnGetFlag = True
             .gPara明細(13).blnGetFlag = True
             .gPara明細(14).blnGetFlag = True
-            .gPara明細(C_レポートT).blnGetFlag = True
-            .gPara明細(C_担当者T).blnGetFlag = True
+            .gPara明細(28).blnGetFlag = True
+            .gPara明細(22).blnGetFlag = True
 
             ' ShowDialog on the minimized detail form performs the fetch. Results are read from
             ' gudtOutTable_1 only when gblnCancel is False.
@@ -2169,11 +2169,11 @@ Private Const C_Pメーカー売上 As Integer = 1
             .gPara明細(2).blnGetFlag = True
             .gPara明細(3).blnGetFlag = True
             .gPara明細(4).blnGetFlag = True
-            .gPara明細(C_委託F).blnGetFlag = True
-            .gPara明細(C_委託T).blnGetFlag = True
-            .gPara明細(C_レポートT).blnGetFlag = True
-            .gPara明細(C_RBN2_1).blnGetFlag = True
-            .gPara明細(C_RBN2_2).blnGetFlag = True
+            .gPara明細(25).blnGetFlag = True
+            .gPara明細(26).blnGetFlag = True
+            .gPara明細(28).blnGetFlag = True
+            .gPara明細(41).blnGetFlag = True
+            .gPara明細(42).blnGetFlag = True
 
             .ShowDialog()
 
@@ -2249,13 +2249,13 @@ Private Const C_Pメーカー売上 As Integer = 1
             .gPara基本(2).intGroup = 0
             .gPara基本(3).intGroup = 1
 
-            .gPara取得(C_日付).blnGetFlag = True      '読込対象項目
+            .gPara取得(3).blnGetFlag = True      '読込対象項目
             .gPara明細(2).blnGetFlag = True      '読込対象項目
             .gPara明細(3).blnGetFlag = True      '読込対象項目
             .gPara明細(4).blnGetFlag = True
-            .gPara明細(C_レポートT).blnGetFlag = True
-            .gPara明細(C_担当者T).blnGetFlag = True
-            .gPara明細(C_クラスF).blnGetFlag = True
+            .gPara明細(28).blnGetFlag = True
+            .gPara明細(22).blnGetFlag = True
+            .gPara明細(23).blnGetFlag = True
             .ShowDialog()
 
             If .gblnCancel Then
