@@ -475,7 +475,7 @@ Private Const C_Pメーカー売上 As Integer = 1
         With gFrmプリント範囲.gudtラジオボックス項目Data(C_ラジオ2)
 
             If .mintFlag = 1 Then
-                Select Case gudtCommandData(1).mstrConnand
+                Select Case gudtCommandData(1).mstrCommand
 
                     ' An empty argument compares equal to Nothing in VB string comparison, so no
                     ' command-line argument selects option 6. Any other value outside 1 to 5, or
@@ -483,8 +483,8 @@ Private Const C_Pメーカー売上 As Integer = 1
                     Case Nothing                        '標準フォーマットで表示
                         .mblnchkNm6_Chk = True
                     Case Else
-                        If IsNumeric(gudtCommandData(1).mstrConnand) Then
-                            Select Case CInt(gudtCommandData(1).mstrConnand)
+                        If IsNumeric(gudtCommandData(1).mstrCommand) Then
+                            Select Case CInt(gudtCommandData(1).mstrCommand)
                                 Case 0
                                     .mblnchkNm6_Chk = True
                                 Case 1
@@ -754,16 +754,16 @@ Private Const C_Pメーカー売上 As Integer = 1
         For i = 0 To strData.GetUpperBound(0)
             Select Case i
                 Case 0
-                    gudtCommandData(1).mstrConnand = strData(0)
+                    gudtCommandData(1).mstrCommand = strData(0)
 
                 Case 1
-                    gudtCommandData(2).mstrConnand = strData(1)
+                    gudtCommandData(2).mstrCommand = strData(1)
                 Case 2
-                    gudtCommandData(3).mstrConnand = strData(2)
+                    gudtCommandData(3).mstrCommand = strData(2)
                 Case 3
-                    gudtCommandData(4).mstrConnand = strData(3)
+                    gudtCommandData(4).mstrCommand = strData(3)
                 Case 4
-                    gudtCommandData(5).mstrConnand = strData(4)
+                    gudtCommandData(5).mstrCommand = strData(4)
                 Case Else
 
             End Select

@@ -57,7 +57,7 @@ INSERT INTO SITZM VALUES (1, 10, 20250405, 1, 1, 10000, 0, 1000, 10000, 0, 1, 10
         H0807TS.gdtbMain = New DataTable
         Dim frmHost As New H0807TS.mFrmH0807TS
         Dim dlg As mFrmプリント範囲 = gFrmプリント範囲
-        AddHandler frmHost.Load, Sub() gudtCommandData(1).mstrConnand = strCommand
+        AddHandler frmHost.Load, Sub() gudtCommandData(1).mstrCommand = strCommand
         AddHandler dlg.Shown, Sub() dlg.BeginInvoke(Sub()
                                                         Try
                                                             subStep(dlg)

@@ -24,7 +24,7 @@ Namespace Global.cls画面
 
     ''' <summary>コマンドライン引数</summary>
     Public Structure udtCommandData
-        Public mstrConnand As String
+        Public mstrCommand As String
     End Structure
 
     ''' <summary>チェックボックス・ラジオボックスのグループ定義</summary>
