@@ -1647,12 +1647,12 @@ Private Const C_Pメーカー売上 As Integer = 1
     '税率毎計算対象額取得
     Private Sub Sub税率別データ_Set(ByVal tenpo As Integer, ByVal siire As Integer, ByVal taxKubn As Integer, ByVal taxComp As Integer, ByVal sougaku As Integer, ByVal dROW As DataRow)
 
-        Dim strDATE As Integer
+        Dim intDATE As Integer
         Dim rowFind As DataRow
         Dim intTaxKubn As Integer
         Dim intTaxRate As Integer       '消費税率
 
-        strDATE = dROW("GDATE")
+        intDATE = dROW("GDATE")
         intTaxKubn = dROW("K_MEISAI_SITZM_TAXNO_D")
         intTaxRate = dROW("K_MEISAI_SITZM_TAXRATE_D")
 
@@ -1664,7 +1664,7 @@ Private Const C_Pメーカー売上 As Integer = 1
             If procTaxCode = 0 Then
                 procTaxCode = 1
             End If
-            Dim tax As clsTAXMF.TaxInfo = gobjTaxMF.GetTaxInfo(procTaxCode, strDATE)
+            Dim tax As clsTAXMF.TaxInfo = gobjTaxMF.GetTaxInfo(procTaxCode, intDATE)
             If Not tax Is Nothing Then
                 intTaxRate = Convert.ToInt32(tax.RITU)
             End If
@@ -1711,12 +1711,12 @@ Private Const C_Pメーカー売上 As Integer = 1
             Dim denp As Integer = dROW("GDENP")
             Dim Seq As Integer = dROW("GSEQ")
 
-            rowFind = gdtbDenpDataTable.Rows.Find(New Object() {tenpo, siire, strDATE, denp, Seq, intTaxRate})
+            rowFind = gdtbDenpDataTable.Rows.Find(New Object() {tenpo, siire, intDATE, denp, Seq, intTaxRate})
             If rowFind Is Nothing Then
                 rowFind = gdtbDenpDataTable.NewRow()
                 rowFind("TENPO") = tenpo
                 rowFind("SIIRECD") = siire
-                rowFind("SDATE") = strDATE
+                rowFind("SDATE") = intDATE
                 rowFind("DENP") = denp
                 rowFind("SEQ") = Seq
                 rowFind("TAXRATE") = intTaxRate
@@ -2539,7 +2539,7 @@ Private Const C_Pメーカー売上 As Integer = 1
         Dim intReport As Integer
         Dim intS As Integer
         Dim intE As Integer
-        Dim dtbx As DataRow                                                       'work
+        Dim drWork As DataRow                                                       'work
 
         intReport = gFrmプリント範囲.txtレポートFrom.Text
         intS = Replace(gFrmプリント範囲.txt日付From.Text, "/", "")
@@ -2553,7 +2553,7 @@ Private Const C_Pメーカー売上 As Integer = 1
         For ii = 0 To intMax - 1
             gFrmプリント範囲.CntFP.mcntFPintPbar(1) = ii
             gFrmプリント範囲.CntFP.cntsubFP_Disp(6)
-            dtbx = dtbSiire.Rows(ii)
+            drWork = dtbSiire.Rows(ii)
 
             ' Report value 0 means the entered date range is used for every supplier, so every
             ' supplier is kept. Here intnI always equals ii, so the ReDim by ii keeps the array
@@ -2561,14 +2561,14 @@ Private Const C_Pメーカー売上 As Integer = 1
             If intReport = 0 Then
                 intnI = intnI + 1
                 ReDim Preserve gSiire_Item(ii)
-                gSiire_Item(intnI).intSiire = dtbx("SIIRE")
+                gSiire_Item(intnI).intSiire = drWork("SIIRE")
                 gSiire_Item(intnI).intSime_DateS = intS
                 gSiire_Item(intnI).intSime_DateE = intE
 
                 With gobjSiire
                     .sub_Clear_All()
                     .mudtSIIRE(0).mintKAISYA = gintIni会社
-                    .mudtSIIRE(0).mintCD = dtbx("SIIRE")
+                    .mudtSIIRE(0).mintCD = drWork("SIIRE")
                     If .fnc仕入先_get Then
                         gSiire_Item(intnI).intSOUGAKU = .mudtSIIRE(0).mintSOUGAKU
                         gSiire_Item(intnI).intTaxKubn = .mudtSIIRE(0).mintTAXKUBN
@@ -2592,7 +2592,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
                     .sub_Clear_All()
                     .mudtSIIRE(0).mintKAISYA = gintIni会社
-                    .mudtSIIRE(0).mintCD = dtbx("SIIRE")
+                    .mudtSIIRE(0).mintCD = drWork("SIIRE")
                     ' Any other report value is a closing day. Fnc締日のチェック gives 0 for a supplier
                     ' that does not close on it, and such a supplier is left out of gSiire_Item
                     ' entirely.
@@ -2602,13 +2602,13 @@ Private Const C_Pメーカー売上 As Integer = 1
                     If ln締日 <> 0 Then
                         intnI = intnI + 1
                         ReDim Preserve gSiire_Item(intnI)
-                        gSiire_Item(intnI).intSiire = dtbx("SIIRE")
+                        gSiire_Item(intnI).intSiire = drWork("SIIRE")
                         '仕入先複数の場合、それぞれの範囲を取得する
                         Call sub範囲日付を取得する(ln締日, intnI)
 
                         .sub_Clear_All()
                         .mudtSIIRE(0).mintKAISYA = gintIni会社
-                        .mudtSIIRE(0).mintCD = dtbx("SIIRE")
+                        .mudtSIIRE(0).mintCD = drWork("SIIRE")
                         If .fnc仕入先_get Then
                             gSiire_Item(intnI).intSOUGAKU = .mudtSIIRE(0).mintSOUGAKU
                             gSiire_Item(intnI).intTaxKubn = .mudtSIIRE(0).mintTAXKUBN
