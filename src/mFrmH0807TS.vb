@@ -967,9 +967,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
 #Region "ＣＳＶ書込み"
     Private Sub subＣＳＶ書出処理()
-        Dim strCSV_Write_File_Name As String
         Dim intCSV_Write_Status As Integer
-        strCSV_Write_File_Name = ""
         intCSV_Write_Status = 0
 
         '現在出力中のタイトルを保存
@@ -998,7 +996,6 @@ Private Const C_Pメーカー売上 As Integer = 1
         gobjCommDB.mstrCSV_Write_Filter = "CSVファイル(*.csv)|*.CSV"                 ' ***04/01/22
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".CSV"                                 ' ***04/01/22
         gobjCommDB.pfcCSV_Write_Main()
-        strCSV_Write_File_Name = gobjCommDB.mstrCSV_Write_File_Name
         intCSV_Write_Status = gobjCommDB.mintCSV_Write_Status
 
         Select Case intCSV_Write_Status
@@ -1565,13 +1562,11 @@ Private Const C_Pメーカー売上 As Integer = 1
     Private Sub subMain_Insert_伝票年(ByVal Row As DataRow, ByVal intTenpo As Integer)
 
         Dim newRow As DataRow
-        Dim intTENPOCD As Integer
         Dim strSiireName As String
         Dim intSiireTaxKbn As Integer
         Dim blnFindFlag As Boolean
 
         newRow = gdtbMain.NewRow
-        intTENPOCD = Row("GTENPO")
         newRow("TENPO") = intTenpo
         newRow("SIIRECD") = CInt(Row("GSIIRE"))
 
@@ -1809,7 +1804,6 @@ Private Const C_Pメーカー売上 As Integer = 1
                 Dim tenpo As Integer
                 Dim siire As Integer
                 Dim procTaxRate As Integer
-                Dim procTaxKubun As Integer
                 Dim procTaxComp As Integer
                 Dim procTaxedAmountS As Decimal
                 Dim procTaxedAmountU As Decimal
@@ -1818,7 +1812,6 @@ Private Const C_Pメーカー売上 As Integer = 1
                 tenpo = drTax("TENPO")
                 siire = drTax("SIIRECD")
                 procTaxRate = drTax("TAXRATE")
-                procTaxKubun = drTax("TaxKubn")
                 procTaxComp = drTax("TaxComp")
 
                 procTaxedAmountS = drTax("STaxedAmount")
@@ -1960,7 +1953,6 @@ Private Const C_Pメーカー売上 As Integer = 1
 #Region "Daytableに日付情報を設定"
     Private Sub subDate_get(ByVal intSouYyyyMm As Integer)
 
-        Dim i As Integer
         With gobj日付管理
             'パラメータの設定
             .mint期首 = gint期首
@@ -2385,7 +2377,6 @@ Private Const C_Pメーカー売上 As Integer = 1
                     End If
 
                 Case C_FＰＤＦ
-                    Dim work As Integer
                     If Fnc実行条件チェック() = True Then
 
                         Call sub問合せ実行処理()
@@ -2399,8 +2390,7 @@ Private Const C_Pメーカー売上 As Integer = 1
                             gFrmプリント範囲.CntFP.cntsubFP_Disp(5)
                             ' The PDF is produced only when the save dialog returns status 0. Any
                             ' other status only shows its message.
-                            work = subPDFFile_Out()
-                            If work = 0 Then
+                            If subPDFFile_Out() = 0 Then
                                 gintPrintType = 3
                                 frmPRINT.ShowDialog()
                                 frmPRINT.Dispose()
@@ -2448,9 +2438,7 @@ Private Const C_Pメーカー売上 As Integer = 1
     End Sub
 
     Public Sub gFrmプリント範囲_TxtIn(ByVal e As System.Int32)
-        Dim dmy As Integer
 
-        dmy = e
 
     End Sub
 
@@ -2460,17 +2448,13 @@ Private Const C_Pメーカー売上 As Integer = 1
         'True = 条件ＯＫ
         'Flase = 条件ＮＧ
 
-        Dim i As Integer                                                            'Loopｶｳﾝﾀｰ
-        Dim dtbx As DataTable                                                       'work
         Dim RecCo As Integer                                                        'レコードカウンター
 
         Dim intFrom As Integer                                                      '
         Dim intTo As Integer                                                        '
-        Dim strName As String                                                       '
 
         intFrom = gFrmプリント範囲.txt仕入先From.Text
         intTo = gFrmプリント範囲.txt仕入先To.Text
-        strName = Replace(gFrmプリント範囲.lbl仕入先.Text, "*", "")
 
         Fnc実行条件チェック = True
 
@@ -2533,7 +2517,6 @@ Private Const C_Pメーカー売上 As Integer = 1
 
 
         Dim intnI As Integer                                                            'Loopｶｳﾝﾀｰ
-        Dim intTCD As Integer                                                   '
         Dim ii As Integer                                                   '
         Dim ln締日 As Integer
         Dim intReport As Integer
@@ -2728,10 +2711,8 @@ Private Const C_Pメーカー売上 As Integer = 1
     'PDFファイルへ出力処理開始 ( END )
     Private Function subPDFFile_Out() As Integer
 
-        Dim strCSV_Write_File_Name As String
         Dim intCSV_Write_Status As Integer
         intCSV_Write_Status = 0
-        strCSV_Write_File_Name = ""
 
         gobjCommDB.mstrCSV_Write_Title = Replace(Replace(gHeaderTitle, "　", ""), " ", "") & "ＰＤＦ書出し"   ' ***03/04/17
 
@@ -2744,7 +2725,6 @@ Private Const C_Pメーカー売上 As Integer = 1
         gobjCommDB.mstrCSV_Write_Filter_Chk = ".PDF"                                 ' ***04/01/22
 
         gobjCommDB.pfcCSV_Write_Main()
-        strCSV_Write_File_Name = gobjCommDB.mstrCSV_Write_File_Name
         intCSV_Write_Status = gobjCommDB.mintCSV_Write_Status
 
         Select Case intCSV_Write_Status
