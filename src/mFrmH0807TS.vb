@@ -2623,7 +2623,7 @@ Private Const C_Pメーカー売上 As Integer = 1
 
         Dim dtmE_Date As Date
         Dim Ms As Integer
-        Dim MyMs As Integer
+        Dim int月日数 As Integer
         Dim ln年月 As Integer
 
         ' The month is widened to yyyymm00 so a day can be added. Month 05 with closing day 20
@@ -2632,8 +2632,8 @@ Private Const C_Pメーカー売上 As Integer = 1
         dtmE_Date = CDate(Format(CInt(Replace(gFrmプリント範囲.txt年月From.Text, "/", "")) * 100 + 1, "0000/00/00"))
 
         If gobjSiire.mintSime_date(intNo) = 99 Then
-            MyMs = Date.DaysInMonth(dtmE_Date.Year, dtmE_Date.Month)
-            gSiire_Item(intJ).intSime_DateE = ln年月 + MyMs
+            int月日数 = Date.DaysInMonth(dtmE_Date.Year, dtmE_Date.Month)
+            gSiire_Item(intJ).intSime_DateE = ln年月 + int月日数
         Else
             gSiire_Item(intJ).intSime_DateE = ln年月 + gobjSiire.mintSime_date(intNo)
         End If
@@ -2642,8 +2642,8 @@ Private Const C_Pメーカー売上 As Integer = 1
         If intNo > 1 Then
             intNo = intNo - 1
             If gobjSiire.mintSime_date(intNo) = 99 Then
-                MyMs = Date.DaysInMonth(dtmE_Date.Year, dtmE_Date.Month)
-                gSiire_Item(intJ).intSime_DateS = ln年月 + MyMs
+                int月日数 = Date.DaysInMonth(dtmE_Date.Year, dtmE_Date.Month)
+                gSiire_Item(intJ).intSime_DateS = ln年月 + int月日数
             Else
                 ' When this is not the supplier's first closing day, the period starts the day
                 ' after the previous closing day in the same month. A previous closing day of 10
@@ -2660,8 +2660,8 @@ Private Const C_Pメーカー売上 As Integer = 1
                     intNo = Ms
                     dtmE_Date = dtmE_Date.AddMonths(-1)
                     If gobjSiire.mintSime_date(intNo) = 99 Then
-                        MyMs = Date.DaysInMonth(dtmE_Date.Year, dtmE_Date.Month)
-                        gSiire_Item(intJ).intSime_DateS = Format(dtmE_Date.AddDays(MyMs), "yyyyMMdd")
+                        int月日数 = Date.DaysInMonth(dtmE_Date.Year, dtmE_Date.Month)
+                        gSiire_Item(intJ).intSime_DateS = Format(dtmE_Date.AddDays(int月日数), "yyyyMMdd")
                     Else
                         gSiire_Item(intJ).intSime_DateS = Format(dtmE_Date.AddDays(gobjSiire.mintSime_date(intNo)), "yyyyMMdd")
                     End If
